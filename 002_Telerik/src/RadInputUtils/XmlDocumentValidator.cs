@@ -19,19 +19,18 @@ namespace Telerik.RadInputUtils
 
 			ClearValidationResult();
 
-			System.Xml.Schema.XmlSchemaCollection Cache=new System.Xml.Schema.XmlSchemaCollection();
-				
-			Cache.Add("",xsdDoc);
-				
-			XmlTextReader tr1=new XmlTextReader(new MemoryStream(Encoding.ASCII.GetBytes(xmlDoc.OuterXml)));
-				
-			XmlValidatingReader vr=new System.Xml.XmlValidatingReader(tr1);
-			vr.XmlResolver = null;
-				
-			vr.Schemas.Add(Cache);
-				
+			// XmlReaderSettings validates on every runtime; Mono's XmlValidatingReader finds no schema in a collection.
+			XmlReaderSettings settings = new XmlReaderSettings();
+			settings.ValidationType = ValidationType.Schema;
+			settings.XmlResolver = null;
+			settings.Schemas.Add("", xsdDoc);
+			
 			// Set the validation event handler.
-			vr.ValidationEventHandler += new ValidationEventHandler(ValidationErrorHandler);
+			settings.ValidationEventHandler += new ValidationEventHandler(ValidationErrorHandler);
+			
+			XmlTextReader tr1=new XmlTextReader(new MemoryStream(Encoding.ASCII.GetBytes(xmlDoc.OuterXml)));
+			
+			XmlReader vr=XmlReader.Create(tr1, settings);
 				
 			// Read the file.
 			while (vr.Read()){}
