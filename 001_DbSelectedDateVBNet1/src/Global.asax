@@ -1,0 +1,1 @@
+<%@ Application Inherits="DbSelectedDateVBNet1.Global" %>
