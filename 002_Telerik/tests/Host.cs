@@ -42,6 +42,7 @@ namespace Telerik.WebControls.Tests
 			int port = ((IPEndPoint)listener.LocalEndpoint).Port;
 			listener.Stop();
 			ProcessStartInfo start = new ProcessStartInfo(Path.Combine(Repo, "host/start.sh"), site + " " + port) { UseShellExecute = false };
+			start.EnvironmentVariables["LC_ALL"] = "C";
 			start.EnvironmentVariables["ADDRESS"] = address;
 			start.EnvironmentVariables["SERVER_NAME"] = serverName;
 			_server = Process.Start(start);
