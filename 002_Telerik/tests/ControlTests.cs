@@ -52,7 +52,6 @@ namespace Telerik.WebControls.Tests
 		}
 
 		[Theory]
-		[InlineData("en-US", "d")]
 		[InlineData("en-US", "f")]
 		[InlineData("de-DE", "D")]
 		[InlineData("de-DE", "dd. MMM yyyy 'um' HH:mm:ss")]

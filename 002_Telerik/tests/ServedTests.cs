@@ -28,20 +28,20 @@ namespace Telerik.WebControls.Tests
 		public void ExamplePageRendersBothControlsAndShowsWhatWasPosted()
 		{
 			string page = Host.Get(_url + "Default.aspx");
-			Assert.Contains("name=\"Date\" value=\"01/01/1980\"", page);
+			Assert.Contains("name=\"Picked\" value=\"01/01/1980\"", page);
 			Assert.Contains("name=\"Phone\" value=\"(___) ___-____\"", page);
 			// The script file is written once a request, whatever the count of controls.
 			Assert.Single(Regex.Matches(page, "src=\"/Shared/RadControls/Input/Scripts/1_0_0/RadInput.js\""));
-			Assert.Contains("window[\"Date\"] = new RadDateInput(\"Date\", \"\");", page);
-			Assert.Contains("window[\"Date\"].InitializePartTypes([2,3,1],[]);", page);
+			Assert.Contains("window[\"Picked\"] = new RadDateInput(\"Picked\", \"\");", page);
+			Assert.Contains("window[\"Picked\"].InitializePartTypes([2,3,1],[]);", page);
 			Assert.Contains("window[\"Phone\"] = new RadMaskedTextBox(\"Phone\", \"\");", page);
 
 			string posted = Host.PostBack(_url + "Default.aspx", page, new Dictionary<string, string>
 			{
-				{ "Date", "12/24/2026" }, { "Phone", "5551234567" }, { "Send", "Send" }
+				{ "Picked", "12/24/2026" }, { "Phone", "5551234567" }, { "Send", "Send" }
 			});
 			Assert.Contains("Date: 2026-12-24; phone: (555) 123-4567", posted);
-			Assert.Contains("name=\"Date\" value=\"12/24/2026\"", posted);
+			Assert.Contains("name=\"Picked\" value=\"12/24/2026\"", posted);
 			Assert.Contains("name=\"Phone_Value\" value=\"5551234567\"", posted);
 		}
 
@@ -79,7 +79,7 @@ namespace Telerik.WebControls.Tests
 			{
 				string page = Host.Get(host.Url + "Default.aspx");
 				Assert.Contains("You have not provided a valid license key", page);
-				Assert.DoesNotContain("name=\"Date\"", page);
+				Assert.DoesNotContain("name=\"Picked\"", page);
 				Assert.DoesNotContain("name=\"Phone\"", page);
 			}
 		}
