@@ -86,6 +86,9 @@ namespace Telerik.WebControls.Tests
 			Assert.Equal(new DateTime(2020, 5, 6), input.DbSelectedDate);
 			input.DbSelectedDate = new DateTime(2021, 7, 8);
 			Assert.Equal(new DateTime(2021, 7, 8), input.SelectedDate);
+			input.Culture = new CultureInfo("de-DE");
+			input.DbSelectedDate = "24.12.2020";
+			Assert.Equal(new DateTime(2020, 12, 24), input.SelectedDate);
 			input.DbSelectedDate = DBNull.Value;
 			Assert.Equal(input.MinDate, input.DbSelectedDate);
 			Assert.False(input.IsEmpty);
@@ -113,6 +116,8 @@ namespace Telerik.WebControls.Tests
 			Assert.True(input.LoadFromPostValue("not a date", "2001-2-3 4:5:6"));
 			Assert.Equal(new DateTime(2001, 2, 3), input.SelectedDate);
 			Assert.False(input.LoadFromPostValue("02/03/2001", "2001-2-3 0:0:0"));
+			Assert.False(input.LoadFromPostValue("not a date", "nor this"));
+			Assert.Equal(new DateTime(2001, 2, 3), input.SelectedDate);
 			Assert.True(input.LoadFromPostValue("02/03/2001", ""));
 			Assert.Equal(input.MinDate, input.SelectedDate);
 		}

@@ -50,6 +50,8 @@ namespace Telerik.WebControls.Tests
 		{
 			string page = Host.Get(_url + "Cases.aspx");
 			Assert.Contains("name=\"German\" value=\"Dienstag, 1. Januar 1980\"", page);
+			// The hidden field is read back in the invariant culture, whatever the page's culture.
+			Assert.Contains("name=\"German_Value\" value=\"1980-1-1 0:0:0\"", page);
 			Assert.Contains("window[\"Events\"].DisplayFormatPosition = 1;", page);
 			Assert.Contains("window[\"Events\"].OnClientValueChanged = 'changed';", page);
 			Assert.Contains("window[\"Events\"].AllowEmptyEnumerations = true;", page);

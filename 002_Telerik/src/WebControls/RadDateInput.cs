@@ -163,7 +163,7 @@ namespace Telerik.WebControls
 				if (value == null || value is System.DBNull)
 					SelectedDate = MinDate;
 				else if (value is string)
-					SelectedDate = DateTime.Parse((string) value);
+					SelectedDate = DateTime.Parse((string) value, Culture);
 				else
 					SelectedDate = (DateTime) value;
 			}
@@ -563,7 +563,7 @@ namespace Telerik.WebControls
 
 			RebuildMaskParts();
 			
-			if (this.SelectedDate.Equals(parsed))
+			if (parsed == DateTime.MinValue || this.SelectedDate.Equals(parsed))
 				return false;
 
 			SelectedDate = parsed;
@@ -633,7 +633,7 @@ namespace Telerik.WebControls
 		{
 			get
 			{
-				return this.SelectedDate.ToString(HiddenFieldDateFormat);
+				return this.SelectedDate.ToString(HiddenFieldDateFormat, CultureInfo.InvariantCulture);
 			}
 		}
 	}

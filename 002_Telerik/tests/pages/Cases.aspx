@@ -1,4 +1,4 @@
-<%@ Page %>
+<%@ Page Culture="th-TH" %>
 <%@ Register TagPrefix="rad" Namespace="Telerik.WebControls" Assembly="RadInput" %>
 <html><body><form id="Form1" runat="server">
 	<rad:RadDateInput ID="German" runat="server" Culture="de-DE" DateFormat="D" />
