@@ -127,8 +127,11 @@ namespace Telerik.WebControls
 						if (bound != null && !bound.ReadOnly)
 							InitializeEditor(bound, item[bound.UniqueName]);
 					}
+					GridCommandEventArgs args = new GridCommandEventArgs(item);
 					if (UpdateCommand != null)
-						UpdateCommand(this, new GridCommandEventArgs(item));
+						UpdateCommand(this, args);
+					if (args.Canceled)
+						return;
 				}
 				EditIndex = -1;
 			}
@@ -258,5 +261,8 @@ namespace Telerik.WebControls
 		}
 
 		public GridItem Item { get; private set; }
+
+		/// <summary>Set by an UpdateCommand handler to keep the item in edit mode.</summary>
+		public bool Canceled { get; set; }
 	}
 }

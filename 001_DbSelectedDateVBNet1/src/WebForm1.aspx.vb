@@ -91,9 +91,11 @@ Public Class WebForm1
 
         row.BeginEdit()
         Try
-            row("BirthDate") = editor.DatePicker.DbSelectedDate
+            row("BirthDate") = If(editor.DatePicker.DbSelectedDate, DBNull.Value)
             row.EndEdit()
         Catch ex As Exception
+            row.CancelEdit()
+            e.Canceled = True
         End Try
 
     End Sub
