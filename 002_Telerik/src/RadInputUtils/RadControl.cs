@@ -418,8 +418,7 @@ namespace Telerik.RadInputUtils
 		{
 			get
 			{
-				string[] javaScriptFiles = new string[0];
-				return javaScriptFiles;
+				return new string[0];
 			}
 		}
 
@@ -427,8 +426,7 @@ namespace Telerik.RadInputUtils
 		{
 			get
 			{
-				string[] controlCssFiles = new string[0];
-				return controlCssFiles;
+				return new string[0];
 			}
 		}
 

@@ -122,9 +122,7 @@ namespace Telerik.WebControls
 			get
 			{
 				string selectedFormat = DateFormatParser.MapShortCuts(this.DateFormat, DateTimeFormatInfo.GetInstance(this.Culture));
-				selectedFormat.Replace("'", "");
-				DateTime selected = new DateTime();
-				selected = System.DateTime.ParseExact(TextWithLiterals, selectedFormat, Culture);
+				DateTime selected = System.DateTime.ParseExact(TextWithLiterals, selectedFormat, Culture);
 
 				if (selected < MinDate)
 				{
