@@ -29,7 +29,7 @@ Public Class WebForm1
     Public ReadOnly Property EmployeesData() As DataSet
         Get
             Dim ds As System.Data.DataSet = CType(Session("EmployeesData"), System.Data.DataSet)
-            If (Not (ds) Is Nothing) Then
+            If Not ds Is Nothing Then
                 Return ds
             End If
             ds = New DataSet
@@ -71,8 +71,7 @@ Public Class WebForm1
         ' This cast holds only while CreateColumnEditor assigns a RadDatePickerEditor to
         ' BirthDate.
         Dim column As GridBoundColumn = CType(e.Item.OwnerTableView.GetColumn("BirthDate"), GridBoundColumn)
-        Dim editor As RadDatePickerEditor = CType(CType(column, GridEditableColumn).ColumnEditor, _
-            RadDatePickerEditor)
+        Dim editor As RadDatePickerEditor = CType(column.ColumnEditor, RadDatePickerEditor)
 
         Dim row As DataRow
         'editable item in edit mode
@@ -119,7 +118,7 @@ Public Class RadDatePickerEditor
     Public Overrides ReadOnly Property IsInitialized() As Boolean
         Get
             ' True once the picker exists, whether it was created or loaded from the container.
-            Return ((Not Me.picker Is Nothing))
+            Return Not Me.picker Is Nothing
         End Get
     End Property
 
