@@ -13,21 +13,21 @@ Public Class DataSourceHelperVB
     ' Provides a wrapper for retrieving recordsets from the database
     Public Shared Function GetDataTable(ByVal query As String) As DataTable
 
-        Dim db1Conn As OleDbConnection = New OleDbConnection(connectionString)
-        Dim db1DataAdapter As OleDbDataAdapter = New OleDbDataAdapter
+        Dim dbConn As OleDbConnection = New OleDbConnection(connectionString)
+        Dim dbDataAdapter As OleDbDataAdapter = New OleDbDataAdapter
 
-        db1DataAdapter.SelectCommand = New OleDbCommand(query, db1Conn)
+        dbDataAdapter.SelectCommand = New OleDbCommand(query, dbConn)
 
-        Dim employeeData As DataTable = New DataTable
+        Dim table As DataTable = New DataTable
         ' The connection is opened before Try, so Finally only closes one that opened. Close still
         ' runs when Fill throws.
-        db1Conn.Open()
+        dbConn.Open()
         Try
-            db1DataAdapter.Fill(employeeData)
+            dbDataAdapter.Fill(table)
         Finally
-            db1Conn.Close()
+            dbConn.Close()
         End Try
-        Return employeeData
+        Return table
 
     End Function
 
@@ -36,19 +36,19 @@ Public Class DataSourceHelperVB
 
         ' dbFile is an app-relative path such as "~/db1.mdb", resolved by MapPath against the
         ' current request.
-        Dim db1Conn As OleDbConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & HttpContext.Current.Server.MapPath(dbFile))
-        Dim db1DataAdapter As OleDbDataAdapter = New OleDbDataAdapter
+        Dim dbConn As OleDbConnection = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & HttpContext.Current.Server.MapPath(dbFile))
+        Dim dbDataAdapter As OleDbDataAdapter = New OleDbDataAdapter
 
-        db1DataAdapter.SelectCommand = New OleDbCommand(query, db1Conn)
+        dbDataAdapter.SelectCommand = New OleDbCommand(query, dbConn)
 
-        Dim employeeData As DataTable = New DataTable
-        db1Conn.Open()
+        Dim table As DataTable = New DataTable
+        dbConn.Open()
         Try
-            db1DataAdapter.Fill(employeeData)
+            dbDataAdapter.Fill(table)
         Finally
-            db1Conn.Close()
+            dbConn.Close()
         End Try
-        Return employeeData
+        Return table
 
     End Function
 
